@@ -652,6 +652,7 @@ Module mdlRegAccess
                 ' Each byte becomes two uppercase hex digits, so 10 reads as "0A" and the bytes 10
                 ' and 188 read as "0ABC". Text written in lower case by WriteBinary therefore
                 ' comes back in upper case.
+                sValue = ""
                 For i = 0 To (oAny.Length - 1)
                     iTemp = Integer.Parse(oAny(i).ToString)
                     sTemp = iTemp.ToString("X")
@@ -661,8 +662,6 @@ Module mdlRegAccess
                     ElseIf iLen = 1 Then
                         sTemp = "0" + sTemp
                     End If
-                    ' Digits are appended to whatever sValue already holds, so the caller must
-                    ' pass it empty or Nothing to get just this value.
                     sValue = sValue + sTemp
                 Next
                 bReadBinary = True
@@ -883,16 +882,16 @@ Module mdlRegAccess
     Private Function CreateKeyAsNeeded(ByVal HKey As String, ByVal ParentKey As String) As Boolean
         Dim Ky As String
         Dim ParentKyArray() As String = ParentKey.Split("\")
-        ' "\" stands for the hive root only while the first segment is looked up. It is then
+        ' "" stands for the hive root only while the first segment is looked up. It is then
         ' replaced by that segment, not prefixed to it, so later paths carry no leading backslash.
-        Dim ParentKy As String = "\"
+        Dim ParentKy As String = ""
         For Each Ky In ParentKyArray
             ' KeyExists and CreateKey apply GetShort themselves, so the raw HKey can be passed on
             ' unchanged.
             If Not KeyExists(HKey, ParentKy, Ky) Then
                 CreateKey(HKey, ParentKy, Ky)
             End If
-            If ParentKy = "\" Then
+            If ParentKy = "" Then
                 ParentKy = Ky
             Else
                 ParentKy = ParentKy + "\" + Ky
