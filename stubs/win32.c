@@ -265,14 +265,16 @@ int SendMessageA(int hwnd, int msg, int wParam, intptr_t lParam)
 
 int OpenProcess(int access, int inherit, int pid)
 {
+    int held = 0;
+
     ensure_loaded();
     for (int i = 0; i < nwindows; i++)
-        if (pid && windows[i].pid == pid)
-            for (int h = 0; h < 64; h++)
-                if (!handles[h]) {
-                    handles[h] = pid;
-                    return (h + 1) * 4;
-                }
+        held |= pid && windows[i].pid == pid;
+    for (int h = 0; held && h < 64; h++)
+        if (!handles[h]) {
+            handles[h] = pid;
+            return (h + 1) * 4;
+        }
     return 0;
 }
 
