@@ -49,9 +49,10 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFClassName = SubFormClass
-        ' If the main window is not found, the parent is 0. EnumChildWindows then walks the
-        ' top-level windows instead.
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByCaption(MainWindowCaption), AddressOf EnumChildWindowByClassName, 0)
+        ' If the main window is not found, nothing is searched: a parent of 0 would make
+        ' EnumChildWindows walk the top-level windows instead.
+        Dim MWHnd As Integer = GetwHndByCaption(MainWindowCaption)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByClassName, 0)
         Return SFHnd
 
     End Function
@@ -62,7 +63,8 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFCaption = SubFormCaption
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByCaption(MainWindowCaption), AddressOf EnumChildWindowByCaption, 0)
+        Dim MWHnd As Integer = GetwHndByCaption(MainWindowCaption)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByCaption, 0)
         Return SFHnd
 
     End Function
@@ -73,7 +75,8 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFClassName = SubFormClass
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByClassName(MainWindowClass), AddressOf EnumChildWindowByClassName, 0)
+        Dim MWHnd As Integer = GetwHndByClassName(MainWindowClass)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByClassName, 0)
         Return SFHnd
 
     End Function
@@ -84,7 +87,8 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFCaption = SubFormCaption
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByClassName(MainWindowClass), AddressOf EnumChildWindowByCaption, 0)
+        Dim MWHnd As Integer = GetwHndByClassName(MainWindowClass)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByCaption, 0)
         Return SFHnd
 
     End Function
@@ -95,7 +99,8 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFClassName = SubFormClass
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByClassNameByPartialCap(MainWindowClass, MainWindowCaption), AddressOf EnumChildWindowByClassName, 0)
+        Dim MWHnd As Integer = GetwHndByClassNameByPartialCap(MainWindowClass, MainWindowCaption)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByClassName, 0)
         Return SFHnd
 
     End Function
@@ -106,7 +111,8 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFClassName = SubFormClass
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByClassNameByCaption(MainWindowClass, MainWindowCaption), AddressOf EnumChildWindowByClassName, 0)
+        Dim MWHnd As Integer = GetwHndByClassNameByCaption(MainWindowClass, MainWindowCaption)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByClassName, 0)
         Return SFHnd
 
     End Function
@@ -117,7 +123,8 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFCaption = SubFormCaption
-        Dim EnumWin As Integer = EnumChildWindows(GetwHndByClassNameByCaption(MainWindowClass, MainWindowCaption), AddressOf EnumChildWindowByCaption, 0)
+        Dim MWHnd As Integer = GetwHndByClassNameByCaption(MainWindowClass, MainWindowCaption)
+        If MWHnd <> 0 Then EnumChildWindows(MWHnd, AddressOf EnumChildWindowByCaption, 0)
         Return SFHnd
 
     End Function

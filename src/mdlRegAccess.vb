@@ -9,9 +9,9 @@ Imports Microsoft.Win32
 Module mdlRegAccess
 
     ''' <summary>
-    ''' Creates KeyName directly under ParentKey, which must already exist. Returns False only for
-    ''' an unknown hive name. It also returns True when KeyName is already there, because
-    ''' CreateSubKey opens an existing key.
+    ''' Creates KeyName directly under ParentKey, which must already exist. Returns False for an
+    ''' unknown hive name or a missing ParentKey. It also returns True when KeyName is already
+    ''' there, because CreateSubKey opens an existing key.
     ''' </summary>
     Public Function CreateKey(ByVal HKey As String, ByVal ParentKey As String, ByVal KeyName As String) As Boolean
         'creates a NEW key
@@ -35,6 +35,7 @@ Module mdlRegAccess
             Case Else
                 Return False
         End Select
+        If rkey Is Nothing Then Return False
 
         rkey.CreateSubKey(KeyName)
         CreateKey = True
@@ -114,6 +115,7 @@ Module mdlRegAccess
             Case Else
                 Return False
         End Select
+        If rkey Is Nothing Then Return False
 
         sKeys = rkey.GetSubKeyNames
         iCount = sKeys.Length
@@ -145,7 +147,7 @@ Module mdlRegAccess
     End Function
     ''' <summary>
     ''' KeyNames receives the direct children of ParentKey, or an empty array when there are none.
-    ''' Returns False only for an unknown hive name.
+    ''' Returns False for an unknown hive name or a missing ParentKey.
     ''' </summary>
     Public Function EnumKeys(ByVal HKey As String, ByVal ParentKey As String, ByRef KeyNames As String()) As Boolean
         'return an array of subkey names(if any)
@@ -169,6 +171,7 @@ Module mdlRegAccess
             Case Else
                 Return False
         End Select
+        If rkey Is Nothing Then Return False
 
         KeyNames = rkey.GetSubKeyNames
 
@@ -207,6 +210,7 @@ Module mdlRegAccess
             Case Else
                 Return False
         End Select
+        If rkey Is Nothing Then Return False
 
         iCount = rkey.SubKeyCount
         If iCount > 0 Then bHaveSubKey = True
@@ -600,9 +604,14 @@ Module mdlRegAccess
             j = i * 2
             sTemp = sInput(j) + sInput(j + 1)
             ' Each pair of hex digits forms one byte, e.g. "BC" gives 188. Upper and lower case
-            ' both parse. A character that is not a hex digit throws out of this function instead
-            ' of returning False.
-            b(i) = CType(Convert.ToInt32(sTemp, 16), Byte)
+            ' both parse. A character that is not a hex digit closes the key and throws out of
+            ' this function instead of returning False.
+            Try
+                b(i) = CType(Convert.ToInt32(sTemp, 16), Byte)
+            Catch
+                rkey.Close()
+                Throw
+            End Try
         Next
 
         rkey.SetValue(sName, b, RegistryValueKind.Binary)
@@ -745,16 +754,17 @@ Module mdlRegAccess
             Case Else
                 Return False
         End Select
+        If rkey Is Nothing Then Return False
 
         rkey.GetValueNames()
         sVals = rkey.GetValueNames()
         iCount = sVals.Length
         If iCount > 0 Then
             For i = 0 To iCount - 1
-                ' Names are compared without case, and the first match returns at once.
+                ' Names are compared without case, and the first match ends the search.
                 If sVals(i).ToLower = ValName.ToLower Then
                     bValueExists = True
-                    Return bValueExists
+                    Exit For
                 End If
             Next
         End If
@@ -795,6 +805,7 @@ Module mdlRegAccess
             Case Else
                 Return False
         End Select
+        If rkey Is Nothing Then Return False
 
         ValNames = rkey.GetValueNames()
         ReDim ValObjects(0 To ValNames.Length - 1)

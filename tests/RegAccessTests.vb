@@ -45,6 +45,19 @@ Public Class RegAccessTests
     End Sub
 
     <Fact>
+    Public Sub MissingParentKeyGivesFalse()
+        Dim Names As String() = Nothing
+        Dim Objects As Object() = Nothing
+        Dim Kinds As RegistryValueKind() = Nothing
+        Assert.False(CreateKey("HKCU", "Software\" & KeysRoot, "child"))
+        Assert.False(KeyExists("HKCU", "Software\" & KeysRoot, "child"))
+        Assert.False(EnumKeys("HKCU", "Software\" & KeysRoot, Names))
+        Assert.False(HaveSubKey("HKCU", "Software\" & KeysRoot))
+        Assert.False(ValueExists("HKCU", ValuesKey, "Text"))
+        Assert.False(EnumValues("HKCU", ValuesKey, Names, Objects, Kinds))
+    End Sub
+
+    <Fact>
     Public Sub ValuesOfEachKindMakeTheRoundTrip()
         Dim Text As String = Nothing, Expand As String = Nothing, Hex As String = "x"
         Dim Lines As String() = Nothing, Picked As String() = Nothing

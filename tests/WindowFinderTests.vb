@@ -24,8 +24,9 @@ Public Class WindowFinderTests
     <Fact>
     Public Sub IndexZeroMissingMainWindowOrMissingControlFindsNothing()
         Assert.Equal(0, SubFormHndByClassNameWithMWHnd(2000, "RichEdit20A", 0))
-        ' With no main window the top-level windows are searched, and none is a nick list.
-        Assert.Equal(0, SubFormHndByClassNameWithMWCaption("No Such Window", "SysListView32", 1))
+        ' With no main window nothing is searched, not even the top-level rooms.
+        Assert.Equal(0, SubFormHndByClassNameWithMWCaption("No Such Window", RoomClass, 1))
+        Assert.Equal(0, SubFormHndByCaptionWithMWClass("NoSuchClass", "Night Owls Lounge - Voice Group Chat", 1))
         Assert.Equal(0, SubFormHndByClassNameWithMWClassWithPartialMWCaption(RoomClass, "No Such Room", "SysListView32", 1))
         Assert.Equal(0, SubFormHndByClassNameWithMWClassWithPartialMWCaption("SEINFELD_SUPERMAN", "Coffee", "SysListView32", 1))
         Assert.Equal(0, SubFormHndByClassNameWithMWClassWithPartialMWCaption(RoomClass, "", "SysListView32", 1))
