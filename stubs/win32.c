@@ -11,7 +11,7 @@
  * Each process of the desktop has its own address space: VirtualAllocEx hands out blocks at
  * addresses that fit in 32 bits, and Read/WriteProcessMemory copy between it and the caller.
  *
- * Built by the README's build command into libwin32stub.so, with the names Mono probes for
+ * Built by stubs/run.sh into stubs/bin/libwin32stub.so, with the names Mono probes for
  * (libuser32.so, libUSER32.so, libkernel32.so, libshfolder.so) as links to it.
  */
 #include <stdint.h>
