@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' Jobs 2 and 3: mdlPalInfo's values for the client stand-in of stubs/client (version 9.3), which
+''' mdlPalInfo's values for the client stand-in of stubs/client (version 9.3), which
 ''' the test command runs first, and the Windows folder that WINDIR names.
 ''' </summary>
 Public Class ClientInfoTests

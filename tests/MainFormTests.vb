@@ -1,6 +1,5 @@
 ''' <summary>
-''' Jobs 1 to 4 through the main form, as My.Application starts it, on the sample desktop and the
-''' client stand-in.
+''' The main form, as My.Application starts it, on the sample desktop and the client stand-in.
 ''' </summary>
 Public Class MainFormTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 4: mdlSysListView on the nick list of the sample's Night Owls Lounge room (handle 3006),
+''' mdlSysListView on the nick list of the sample's Night Owls Lounge room (handle 3006),
 ''' whose rows hold the nicks @Moonlight, Eve, Frank and Grace in column 2.
 ''' </summary>
 Public Class NickListTests

@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Jobs 6 and 7: mdlRegAccess on keys of the tests' own under HKCU\Software, removed at the end.
+''' mdlRegAccess on keys of the tests' own under HKCU\Software, removed at the end.
 ''' </summary>
 Public Class RegAccessTests
     Implements IDisposable

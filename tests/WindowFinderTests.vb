@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 5: mdlGetHnd's finders on the sample desktop of stubs/desktop.txt, whose handles the
+''' mdlGetHnd's finders on the sample desktop of stubs/desktop.txt, whose handles the
 ''' asserts name: the main window 1000 and the rooms 2000 (Coffee House) and 3000 (Night Owls
 ''' Lounge), each with its controls numbered from the room's handle.
 ''' </summary>
