@@ -138,7 +138,7 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFClassName = SubFormClass
-        Dim EnumWin As Integer = EnumChildWindows(Hnd, AddressOf EnumChildWindowByClassName, 0)
+        EnumChildWindows(Hnd, AddressOf EnumChildWindowByClassName, 0)
         Return SFHnd
 
     End Function
@@ -149,7 +149,7 @@ Module mdlGetHnd
         SFClassHit = 0
         SFClassIndex = SubFormClassIndex
         SFCaption = SubFormCaption
-        Dim EnumWin As Integer = EnumChildWindows(Hnd, AddressOf EnumChildWindowByCaption, 0)
+        EnumChildWindows(Hnd, AddressOf EnumChildWindowByCaption, 0)
         Return SFHnd
 
     End Function
@@ -160,9 +160,9 @@ Module mdlGetHnd
     ''' </summary>
     Private Function EnumChildWindowByClassName(ByVal hChild As Integer, ByVal lParam As Integer) As Integer
 
-        Dim sWindowName As New StringBuilder(StringBufferLength)
-        GetClassName(hChild, sWindowName, StringBufferLength)
-        If LCase(sWindowName.ToString) = LCase(SFClassName) Then
+        Dim sClassName As New StringBuilder(StringBufferLength)
+        GetClassName(hChild, sClassName, StringBufferLength)
+        If LCase(sClassName.ToString) = LCase(SFClassName) Then
             SFClassHit = SFClassHit + 1
             If SFClassHit = SFClassIndex Then
                 SFHnd = hChild
@@ -218,12 +218,12 @@ Module mdlGetHnd
         Dim currentChild As Integer
         Dim partialCaptionhWnds() As Integer = {0}
         If Not ClassName = "" Then
-            tempClassBuffer = New System.Text.StringBuilder(255)
+            tempClassBuffer = New System.Text.StringBuilder(StringBufferLength)
             GetwHndByPartialCaption(KnownCaption, partialCaptionhWnds)
             ' When no title matched, the list holds just 0, so the class check finds nothing and 0
             ' is returned.
             For Each currentChild In partialCaptionhWnds
-                GetClassName(currentChild, tempClassBuffer, 255)
+                GetClassName(currentChild, tempClassBuffer, StringBufferLength)
                 If ClassName.ToLower = tempClassBuffer.ToString.ToLower Then
                     Return currentChild
                 End If
@@ -287,12 +287,12 @@ Module mdlGetHnd
     ''' </summary>
     Private Sub FindMWPartialCaption()
         ReDim wHndPartialCap(0)
-        Dim hWnd1 As Integer = EnumWindows(AddressOf FindMWPartialCaptions, 0)
+        EnumWindows(AddressOf FindMWPartialCaptions, 0)
     End Sub
 
     Private Sub FindMWClassName()
         ReDim wHndClassName(0)
-        Dim hWnd1 As Integer = EnumWindows(AddressOf FindMWClassNames, 0)
+        EnumWindows(AddressOf FindMWClassNames, 0)
     End Sub
 
     ''' <summary>
@@ -315,10 +315,9 @@ Module mdlGetHnd
                     ' The upper bound is set to the old length, so the array grows by one. For
                     ' example, a length of 2 becomes 3 and the new handle goes into index 2.
                     ReDim Preserve wHndPartialCap(wHndPartialCap.Length)
-                    Dim tmpcnt As Integer = wHndPartialCap.Length - 1
                     Try
 
-                        wHndPartialCap(tmpcnt) = hWnd
+                        wHndPartialCap(wHndPartialCap.Length - 1) = hWnd
                     Catch
 
                     End Try
@@ -337,16 +336,14 @@ Module mdlGetHnd
     ''' </summary>
     Private Function FindMWClassNames(ByVal hWnd As Integer, ByVal lParam As Integer) As Boolean
         Try
-            Dim windowname As New StringBuilder(StringBufferLength)
-            GetClassName(hWnd, windowname, StringBufferLength)
-            Dim windowtext As String = windowname.ToString
-            If LCase(windowname.ToString) = LCase(MWClassName) Then
+            Dim classNameBuffer As New StringBuilder(StringBufferLength)
+            GetClassName(hWnd, classNameBuffer, StringBufferLength)
+            If LCase(classNameBuffer.ToString) = LCase(MWClassName) Then
                 If wHndClassName.Length = 1 And wHndClassName(0) = 0 Then
                     wHndClassName(0) = hWnd
                 Else
                     ReDim Preserve wHndClassName(wHndClassName.Length)
-                    Dim tmpcnt As Integer = wHndClassName.Length - 1
-                    wHndClassName(tmpcnt) = hWnd
+                    wHndClassName(wHndClassName.Length - 1) = hWnd
                 End If
             End If
 
