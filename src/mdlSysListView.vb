@@ -7,17 +7,17 @@ Module mdlSysListView
     Private Const LVM_FIRST As Integer = &H1000
     Private Const LVM_GETITEMCOUNT As Integer = LVM_FIRST + 4
     Private Const LVM_GETNEXTITEM As Integer = LVM_FIRST + 12
-    Private Const LVM_SETITEMSTATE As Decimal = LVM_FIRST + 43
-    Private Const LVM_FINDITEM As Long = LVM_FIRST + 13
+    Private Const LVM_SETITEMSTATE As Integer = LVM_FIRST + 43
+    Private Const LVM_FINDITEM As Integer = LVM_FIRST + 13
     Private Const LVM_SETITEMPOSITION As Integer = LVM_FIRST + 15
     Private Const LVM_GETITEMPOSITION As Integer = LVM_FIRST + 16
     Private Const LVM_GETITEMTEXT As Integer = LVM_FIRST + 45
-    Private Const LVM_SORTITEMS As Long = LVM_FIRST + 48
+    Private Const LVM_SORTITEMS As Integer = LVM_FIRST + 48
     Private Const LVM_GETSELECTEDCOUNT As Integer = LVM_FIRST + 50
     Private Const LVM_GETITEM As Integer = LVM_FIRST + 75
     Private Const LVNI_SELECTED As Integer = &H2
-    Private Const LVFI_PARAM As Long = &H1
-    Private Const LVIF_TEXT As Long = 1
+    Private Const LVFI_PARAM As Integer = &H1
+    Private Const LVIF_TEXT As Integer = 1
     Private Const LVM_FINDITEMW As Integer = &H1013
     Private Const LVIS_SELECTED As Integer = &H2
     Private Const LVIF_STATE As Integer = &H8
@@ -71,11 +71,11 @@ ByVal dwSize As Integer, ByVal dwFreeType As Integer) As Integer
     Function SLVItemIndex(ByVal lstviewhwnd As Integer, ByVal Item As String, ByRef ItemIndex As Integer) As Boolean
         Dim i As Short
         Dim lvi As LV_ITEMA
-        Dim cnt As Integer, pid As Integer, ph As Integer, bRead As Integer, rString As String = String.Empty, secondBuffer() As Byte
+        Dim cnt As Integer, pid As Integer, ph As Integer, rString As String = String.Empty, textBytes() As Byte
         cnt = SendMessage(lstviewhwnd, LVM_GETITEMCOUNT, 0, 0)
         ' The array holds 256 bytes (0 to 255), but only 255 are read into it, so the last byte
         ' stays zero and the scan below always stops.
-        ReDim secondBuffer(255)
+        ReDim textBytes(StringBufferLength)
         GetWindowThreadProcessId(lstviewhwnd, pid)
         ' Rights 8 + 16 + 32 = 56 cover VirtualAllocEx, ReadProcessMemory and WriteProcessMemory
         ' in the list view's process.
@@ -94,22 +94,22 @@ ByVal dwSize As Integer, ByVal dwFreeType As Integer) As Integer
         Dim lp As Integer = VirtualAllocEx(ph, 0, Len(lvi), MEM_COMMIT, PAGE_READWRITE)
         ' This is written once before the loop, since every row reuses the same structure and text
         ' buffer.
-        bRead = WriteProcessMemory(ph, lp, lvi, Len(lvi), 0)
+        WriteProcessMemory(ph, lp, lvi, Len(lvi), 0)
 
         For i = 0 To cnt - 1
-            bRead = SendMessage(lstviewhwnd, LVM_GETITEMTEXT, i, lp)
+            SendMessage(lstviewhwnd, LVM_GETITEMTEXT, i, lp)
 
-            bRead = ReadProcessMemory(ph, rbuf, secondBuffer(0), StringBufferLength, 0)
-            bRead = ReadProcessMemory(ph, lp, lvi, Len(lvi), 0)
+            ReadProcessMemory(ph, rbuf, textBytes(0), StringBufferLength, 0)
+            ReadProcessMemory(ph, lp, lvi, Len(lvi), 0)
 
             Dim s As Integer
 
             ' Each byte is taken as one character until the first zero byte.
-            For s = LBound(secondBuffer) To UBound(secondBuffer)
-                If Chr(secondBuffer(s)) = vbNullChar Then
+            For s = LBound(textBytes) To UBound(textBytes)
+                If Chr(textBytes(s)) = vbNullChar Then
                     Exit For
                 Else
-                    rString = rString & Chr(secondBuffer(s))
+                    rString = rString & Chr(textBytes(s))
                 End If
             Next s
 
@@ -130,9 +130,9 @@ ByVal dwSize As Integer, ByVal dwFreeType As Integer) As Integer
 ExitFunction:
 
         ' MEM_RELEASE needs a size of 0 to free the whole allocation.
-        bRead = VirtualFreeEx(ph, rbuf, 0, MEM_RELEASE)
-        bRead = VirtualFreeEx(ph, lp, 0, MEM_RELEASE)
-        bRead = CloseHandle(ph)
+        VirtualFreeEx(ph, rbuf, 0, MEM_RELEASE)
+        VirtualFreeEx(ph, lp, 0, MEM_RELEASE)
+        CloseHandle(ph)
     End Function
 
     ''' <summary>
@@ -140,26 +140,24 @@ ExitFunction:
     ''' that the selection changed.
     ''' </summary>
     Function HighLightSLVItem(ByVal hwnd As Integer, ByVal ItemIndex As Integer) As Boolean
-        Dim lp As Integer
+        Dim ph As Integer
         Dim wrPointer As Integer
         Dim pid As Integer
         Dim lvi As LV_ITEMA
-        Dim retLen As Integer
 
         GetWindowThreadProcessId(hwnd, pid)
         If pid <> 0 Then
-            lp = OpenProcess(PROCESS_VM_OPERATION + PROCESS_VM_READ + PROCESS_VM_WRITE, 0, pid)
-            If lp <> 0 Then
-                wrPointer = VirtualAllocEx(lp, 0, Len(lvi), MEM_RESERVE + MEM_COMMIT, PAGE_READWRITE)
+            ph = OpenProcess(PROCESS_VM_OPERATION + PROCESS_VM_READ + PROCESS_VM_WRITE, 0, pid)
+            If ph <> 0 Then
+                wrPointer = VirtualAllocEx(ph, 0, Len(lvi), MEM_RESERVE + MEM_COMMIT, PAGE_READWRITE)
                 lvi.mask = LVIF_STATE
                 ' All bits are set, but stateMask limits the change to the selected bit.
                 lvi.state = -1
                 lvi.stateMask = LVIS_SELECTED
-                WriteProcessMemory(lp, wrPointer, lvi, Len(lvi), 0)
-                retLen = ItemIndex
-                SendMessage(hwnd, LVM_SETITEMSTATE, retLen, wrPointer)
-                VirtualFreeEx(lp, wrPointer, 0, MEM_RELEASE)
-                CloseHandle(lp)
+                WriteProcessMemory(ph, wrPointer, lvi, Len(lvi), 0)
+                SendMessage(hwnd, LVM_SETITEMSTATE, ItemIndex, wrPointer)
+                VirtualFreeEx(ph, wrPointer, 0, MEM_RELEASE)
+                CloseHandle(ph)
                 HighLightSLVItem = True
             End If
         End If
@@ -172,13 +170,13 @@ ExitFunction:
     Function GetSLVSelectedItem(ByVal lstviewhwnd As Integer) As String
         Dim i As Short
         Dim lvi As LV_ITEMA
-        Dim pid As Integer, ph As Integer, bRead As Integer, rString As String = String.Empty, secondBuffer() As Byte
+        Dim pid As Integer, ph As Integer, rString As String = String.Empty, textBytes() As Byte
         Dim SelectedIndex As Integer, cnt As Integer
         ' A start of -1 searches from the first row.
         SelectedIndex = SendMessage(lstviewhwnd, LVM_GETNEXTITEM, -1, LVNI_SELECTED)
 
         cnt = SendMessage(lstviewhwnd, LVM_GETITEMCOUNT, 0, 0)
-        ReDim secondBuffer(255)
+        ReDim textBytes(StringBufferLength)
         GetWindowThreadProcessId(lstviewhwnd, pid)
         ph = OpenProcess(PROCESS_VM_OPERATION + PROCESS_VM_READ + PROCESS_VM_WRITE, 0, pid)
         Dim rbuf As Integer = VirtualAllocEx(ph, 0, StringBufferLength, MEM_COMMIT, PAGE_READWRITE)
@@ -189,29 +187,29 @@ ExitFunction:
         lvi.cchTextMax = StringBufferLength
 
         Dim lp As Integer = VirtualAllocEx(ph, 0, Len(lvi), MEM_COMMIT, PAGE_READWRITE)
-        bRead = WriteProcessMemory(ph, lp, lvi, Len(lvi), 0)
+        WriteProcessMemory(ph, lp, lvi, Len(lvi), 0)
 
         i = SelectedIndex
-        bRead = SendMessage(lstviewhwnd, LVM_GETITEMTEXT, i, lp)
+        SendMessage(lstviewhwnd, LVM_GETITEMTEXT, i, lp)
 
-        bRead = ReadProcessMemory(ph, rbuf, secondBuffer(0), StringBufferLength, 0)
-        bRead = ReadProcessMemory(ph, lp, lvi, Len(lvi), 0)
+        ReadProcessMemory(ph, rbuf, textBytes(0), StringBufferLength, 0)
+        ReadProcessMemory(ph, lp, lvi, Len(lvi), 0)
 
         Dim s As Integer
 
-        For s = LBound(secondBuffer) To UBound(secondBuffer)
-            If Chr(secondBuffer(s)) = vbNullChar Then
+        For s = LBound(textBytes) To UBound(textBytes)
+            If Chr(textBytes(s)) = vbNullChar Then
                 Exit For
             Else
-                rString = rString & Chr(secondBuffer(s))
+                rString = rString & Chr(textBytes(s))
             End If
         Next s
 
         rString = Trim(rString)
 
-        bRead = VirtualFreeEx(ph, rbuf, 0, MEM_RELEASE)
-        bRead = VirtualFreeEx(ph, lp, 0, MEM_RELEASE)
-        bRead = CloseHandle(ph)
+        VirtualFreeEx(ph, rbuf, 0, MEM_RELEASE)
+        VirtualFreeEx(ph, lp, 0, MEM_RELEASE)
+        CloseHandle(ph)
 
         If Len(rString) > 0 Then
             GetSLVSelectedItem = rString
