@@ -9,7 +9,7 @@ Imports System.ComponentModel
 ''' </summary>
 Module mdlPalInfo
 
-#Region "Windows Specfic"
+#Region "Windows Specific"
     ''' <summary>
     ''' Sizes the buffer for SHGetFolderPath, which expects room for at least MAX_PATH characters.
     ''' </summary>
@@ -33,9 +33,8 @@ Module mdlPalInfo
     ''' no form is open. Returns whatever text is in the buffer; the API result code is not checked.
     ''' </summary>
     Private Function GetFolderPath(ByVal CSIDL As Integer) As String
-        Dim ReturnVal As Integer
         Dim Res As New System.Text.StringBuilder(MAX_PATH)
-        ReturnVal = SHGetFolderPath(CType( _
+        SHGetFolderPath(CType( _
         My.Application.OpenForms(0).Handle, Int32), CSIDL, _
         SHGFP_TYPE_CURRENT, 0, Res)
         GetFolderPath = Res.ToString
@@ -47,10 +46,10 @@ Module mdlPalInfo
     ''' </summary>
     Public ReadOnly Property OSVer_x86() As Boolean
         Get
-            Const ProgramFiles86vol As String = "\SysWOW64"
-            Dim AddtionalSysDir As String = WinPath & ProgramFiles86vol
+            Const SysWOW64SubDir As String = "\SysWOW64"
+            Dim SysWOW64Dir As String = WinPath & SysWOW64SubDir
             Dim OSVerString As String = My.Computer.Info.OSFullName
-            If Directory.Exists(AddtionalSysDir) Or InStr(OSVerString, "x64") Then
+            If Directory.Exists(SysWOW64Dir) Or InStr(OSVerString, "x64") Then
                 Return False
             Else
                 Return True
@@ -169,7 +168,7 @@ Module mdlPalInfo
         End Get
     End Property
 
-    Public ReadOnly Property RoomListBannerLoopp() As Integer
+    Public ReadOnly Property RoomListBannerLoop() As Integer
         Get
             Return 4
         End Get
