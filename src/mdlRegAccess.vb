@@ -756,7 +756,6 @@ Module mdlRegAccess
         End Select
         If rkey Is Nothing Then Return False
 
-        rkey.GetValueNames()
         sVals = rkey.GetValueNames()
         iCount = sVals.Length
         If iCount > 0 Then
